@@ -37,7 +37,7 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
-    Public Sub StartShowsTheButtonsAndTheDueSearchSavesWhatItFound()
+    Public Sub StartShowsTheButtonsAndEachSearchSavesWhatItFound()
         Directory.CreateDirectory(Drive & "/apps/docs")
         File.WriteAllText(Drive & "/apps/tool.exe", "")
         File.WriteAllText(Drive & "/apps/docs/tool_guide.pdf", "")
@@ -48,15 +48,23 @@ Public Class MainFormTests
             Assert.False(ToolButton(form).Enabled)
             WaitFor(Function() File.Exists(DataFolder & "/OEMData.xml.enc"))
             Assert.True(ToolButton(form).Enabled)
-        End Using
+            Assert.EndsWith("apps\", SavedTool().Path)
+            Assert.True(SavedTool().SearchedFor)
+            Assert.False(New Config(DataFolder & "\config.xml").NeedToSearch)
+            Assert.Contains("docs\tool_guide.pdf", XmlEncryption.DecryptXml(DataFolder & "\OEMData.xml").ReadToEnd())
 
+            ' The Search button searches again at once, and finds the application where it lies now.
+            Directory.Move(Drive & "/apps", Drive & "/moved")
+            form.Controls.OfType(Of Button).Single(Function(b) b.Text = "Search").PerformClick()
+            WaitFor(Function() SavedTool().Path.EndsWith("moved\"))
+        End Using
+    End Sub
+
+    Private Function SavedTool() As AppButton
         Dim saved As New Config(DataFolder & "\config.xml")
         saved.ReadApps()
-        Assert.EndsWith("apps\", saved(0)(0).Path)
-        Assert.True(saved(0)(0).SearchedFor)
-        Assert.False(saved.NeedToSearch)
-        Assert.Contains("docs\tool_guide.pdf", XmlEncryption.DecryptXml(DataFolder & "\OEMData.xml").ReadToEnd())
-    End Sub
+        Return saved(0)(0)
+    End Function
 
     <Fact>
     Public Sub ButtonStartsItsApplicationWithItsArguments()
