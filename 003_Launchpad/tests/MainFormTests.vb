@@ -46,6 +46,7 @@ Public Class MainFormTests
         Using form As New MainForm(DataFolder)
             form.Show()
             Assert.False(ToolButton(form).Enabled)
+            Assert.Equal("The tool version 1.0", form.Tips.GetToolTip(ToolButton(form)))
             WaitFor(Function() File.Exists(DataFolder & "/OEMData.xml.enc"))
             Assert.True(ToolButton(form).Enabled)
             Assert.EndsWith("apps\", SavedTool().Path)
