@@ -40,14 +40,13 @@ Public Class SearchTests
         Found = apps
     End Sub
 
-    Private Function Search(ByVal cfg As Config, ByVal drive As String, Optional ByVal oem As OEMData = Nothing) As FileFinder
+    Private Sub Search(ByVal cfg As Config, ByVal drive As String, Optional ByVal oem As OEMData = Nothing)
         Environment.SetEnvironmentVariable("LOCAL_DRIVES", drive)
         Dim finder As New FileFinder(cfg, oem)
         AddHandler finder.SearchComplete, AddressOf OnComplete
         finder.BeginSearch()
         Assert.True(finder.SearchThread.Join(20000))
-        Return finder
-    End Function
+    End Sub
 
     ''' <summary>The last folder name of each path found for the application.</summary>
     Private Function FoldersOf(ByVal app As String) As String()
