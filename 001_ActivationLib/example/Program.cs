@@ -19,7 +19,8 @@ namespace ActivationExample
 			long prefixed = crypto.GeneratePassword(key, "LP");
 			Console.WriteLine("Password with prefix LP: {0} (valid: {1})", prefixed, crypto.isValidPassword(prefixed, key, "LP"));
 			long licensed = crypto.GeneratePassword(key, 5, "LP");
-			Console.WriteLine("Password for licences: {0} (licences: {1})", licensed, crypto.GetLicensesWithPrefix(licensed, key));
+			int count = crypto.GetLicensesWithPrefix(licensed, key);
+			Console.WriteLine("Password for licences: {0} (licences: {1})", licensed, count);
 
 			HashSerializer serializer = new HashSerializer();
 			// Before the first save there is no file, so DeSerialize gives null and the trial starts today.
@@ -27,7 +28,7 @@ namespace ActivationExample
 			activation.Key = key;
 			activation.Password = password;
 			LicenseInfo licenses = new LicenseInfo(null);
-			licenses.Total_Licenses = crypto.GetLicensesWithPrefix(licensed, key);
+			licenses.Total_Licenses = count;
 			licenses.Used_Licenses = 1;
 			serializer.Serialize(activation.getHash(), "activation.dat");
 			serializer.Serialize(licenses.getHash(), "licenses.dat");

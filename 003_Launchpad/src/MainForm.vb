@@ -37,7 +37,7 @@ Public Class MainForm
         ShowButtons()
     End Sub
 
-    Friend Sub ShowButtons()
+    Private Sub ShowButtons()
         ButtonPanel.Controls.Clear()
         For g As Integer = 0 To Configuration.Count - 1
             Dim caption As New Label
@@ -95,7 +95,7 @@ Public Class MainForm
     ''' <summary>
     ''' Each application searched for keeps the first path found, if any.
     ''' </summary>
-    Friend Sub ApplySearch(ByVal apps As ArrayList)
+    Private Sub ApplySearch(ByVal apps As ArrayList)
         For Each app As PathlessApp In apps
             Dim button As AppButton = Configuration(app.GroupIndex)(app.AppIndex)
             button.SearchedFor = True
