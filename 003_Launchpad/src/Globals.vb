@@ -21,7 +21,7 @@ Public Module Globals
         ' Counts day boundaries from 05/24/1968 to vDate, so earlier dates give negative values.
         ' The "000" format only pads the text before CLng parses it back, so the number is
         ' unchanged. Ex: 1/1/2000 gives 11544.
-        nJD = CLng(Format(DateDiff(DateInterval.Day, CDate("05/24/1968"), vDate), "000"))
+        nJD = CLng(Format(DateDiff(DateInterval.Day, #5/24/1968#, vDate), "000"))
         Return nJD
     End Function
 
