@@ -72,6 +72,8 @@ Public Class FileFinder
                     ' A device id such as "C:" becomes "C:\", so an application name can be
                     ' appended directly.
                     If Not pathDir.EndsWith("\"c) Then pathDir &= "\"c
+                    ' The drive's own Temp folder, in the form Directory.GetDirectories returns.
+                    exemptDirectories.Add(System.IO.Path.Combine(pathDir, "Temp"))
                     Trace.WriteLine("Enqueueing local hard drive: " & pathDir)
                     'enqueue the drive path for future searching
                     searchQueue.Enqueue(pathDir)
@@ -301,8 +303,8 @@ Public Class FileFinder
             Trace.WriteLine("Stopping search thread")
             StopRequested = True     'stop the search thread
             If Not SearchThread Is Nothing Then
-                ' Waits at most 101 polls of 10 ms, about one second, then stops waiting. The
-                ' reference is dropped whether or not the thread has ended.
+                ' Waits at most 101 polls of 10 ms, about one second, then aborts the thread, so
+                ' that it cannot run on once a new search resets the flag.
                 While SearchThread.IsAlive  'make sure it is dead before continuing
                     Thread.Sleep(10)
                     count += 1
@@ -312,7 +314,10 @@ Public Class FileFinder
                     End If
                 End While
             End If
-            If tip Then Trace.WriteLine("Thread Aborted in Stop()")
+            If tip Then
+                SearchThread.Abort()
+                Trace.WriteLine("Thread Aborted in Stop()")
+            End If
             SearchThread = Nothing
         Catch ex As Exception
             Trace.Write(ex)

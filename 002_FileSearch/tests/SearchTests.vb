@@ -112,6 +112,28 @@ Public Class SearchTests
     End Sub
 
     <Fact>
+    Public Sub SearchStartedAgainEndsTheOneThatDidNotStop()
+        Environment.SetEnvironmentVariable("LOCAL_DRIVES", NewDrive("a/one.exe"))
+        Dim finder As New FileFinder(NewConfig(Button("one.exe")), Nothing)
+        Dim completed As Integer = 0
+        AddHandler finder.SearchComplete, Sub(ByRef apps As ArrayList) Interlocked.Increment(completed)
+        ' The first search hangs in its first update for longer than StopSearching waits.
+        Dim hung As Boolean = False
+        AddHandler finder.SearchUpdate,
+            Sub(location As String)
+                If Not hung AndAlso Thread.CurrentThread.Name = "SP Search Thread" Then hung = True : Thread.Sleep(3000)
+            End Sub
+        finder.BeginSearch()
+        Dim firstThread As Thread = finder.SearchThread
+        Assert.True(SpinWait.SpinUntil(Function() hung, 5000))
+        finder.BeginSearch()
+
+        Assert.True(finder.SearchThread.Join(20000))
+        Assert.True(firstThread.Join(5000))
+        Assert.Equal(1, completed)
+    End Sub
+
+    <Fact>
     Public Sub GuideMatchesAreSavedEncryptedAndReadBack()
         Dim folder As String = NewFolder()
         File.WriteAllText(folder & "/OEMData.xml", "<OEMData><Model><colModel>A</colModel><colTS_Guide>^guide_a.*\.pdf$</colTS_Guide></Model><Model><colModel>B</colModel><colTS_Guide>^guide_b</colTS_Guide></Model></OEMData>")
