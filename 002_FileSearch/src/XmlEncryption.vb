@@ -18,11 +18,10 @@ Public Class XmlEncryption
         ' VB array bounds are inclusive, so Length - 1 gives Length bytes.
         Dim buf(CInt(fs.Length - 1)) As Byte
         fs.Read(buf, 0, CType(fs.Length, Integer))
+        fs.Close()
 
         Dim d As Encryption.Data = enc.Decrypt(New Encryption.Data(buf))
         sr = New StringReader(d.Text)
-
-        fs.Close()
       Else
         If File.Exists(fileName) Then
           Dim tr As TextReader = New StreamReader(New FileStream(fileName, FileMode.Open, FileAccess.Read))
