@@ -17,7 +17,7 @@ Public Class OEMData
             ' If neither file exists, ModelTable stays Nothing and MatchTSGuide returns False from
             ' its catch.
             If File.Exists(FilePath) Or File.Exists(FilePath & ".enc") Then
-                DataStore.ReadXml(XmlEncryption.DecryptXml(FilePath), XmlReadMode.InferSchema)
+                DataStore.ReadXml(XmlEncryption.DecryptXml(FilePath), XmlReadMode.Auto)
                 ModelTable = DataStore.Tables("Model")
                 ' The column is added when the file lacks it, so matches can be stored.
                 If ModelTable.Columns("colTS_Path") Is Nothing Then

@@ -27,7 +27,7 @@ Public Class StatusData
             StatusDataSet = New DataSet
 
             If File.Exists(StatusFilePath) Then
-                StatusDataSet.ReadXml(StatusFilePath, XmlReadMode.InferSchema)
+                StatusDataSet.ReadXml(StatusFilePath, XmlReadMode.Auto)
             Else
                 Dim DT As New DataTable(UpdatesTableName)
                 DT.Columns.Add(New DataColumn(LastConfigUpdateColumnName, System.Type.GetType("System.DateTime")))
