@@ -751,9 +751,7 @@ Public Class Config
 		Try
 			Dim nodeList As XmlNodeList = n.GetElementsByTagName(element)
 
-			If node IsNot Nothing Then
-				node = nodeList.Item(0)
-			End If
+			node = nodeList.Item(0)
 
 			If nodeList.Item(0) Is Nothing Then
 				rs = defaultvalue
@@ -775,7 +773,7 @@ Public Class Config
 		Dim node As XmlNode = Nothing
 		Dim myManufacturer As New ArrayList()
 		Try
-			Dim searchedFor As Boolean = Convert.ToBoolean(GetConfigString(n, "searchedFor", Nothing, ""))
+			Dim searchedFor As Boolean = Convert.ToBoolean(GetConfigString(n, "searchedFor", Nothing, "False"))
 			ullist = n.GetElementsByTagName("manufacturer")
 			For Each node In ullist
 				myManufacturer.Add(node.InnerText)
@@ -1005,7 +1003,7 @@ Public Class Config
 					_hint.Attributes.Append(_att)
 				End If
 				_application.InnerText = Me(i)(n).Application
-				_hint.InnerText = Me(i)(n).Hint
+				_hint.InnerXml = Me(i)(n).Hint
 
 				_path.InnerText = Me(i)(n).Path
 				_excludeFromPath.InnerText = Me(i)(n).ExcludeFromPath
@@ -1091,7 +1089,8 @@ Public Class Config
 			Status.SaveStatus(True)
 		Catch oOrException As Exception
 			Diagnostics.Trace.Write(oOrException)
-
+			' The caller must know that the file was not written.
+			Throw
 		End Try
 	End Sub
 

@@ -18,8 +18,19 @@ Public Class ConfigTests
     End Sub
 
     <Fact>
+    Public Sub ButtonsWithoutManufacturerOrSearchedForAreRead()
+        Dim cfg As Config = SearchTests.NewConfig(
+            SearchTests.Button("one.exe", "<hint required=""true"">Tools</hint>").Replace("<manufacturer>Maker</manufacturer>", ""),
+            SearchTests.Button("two.exe").Replace("<searchedFor>False</searchedFor>", ""))
+
+        Assert.True(cfg(0)(0).HintRequired)
+        Assert.Equal("two.exe", cfg(0)(1).Application)
+        Assert.False(cfg(0)(1).SearchedFor)
+    End Sub
+
+    <Fact>
     Public Sub SavedPathAndSearchedForReadBack()
-        Dim cfg As Config = SearchTests.NewConfig(SearchTests.Button("one.exe", "<hint required=""true"">Tools</hint>"))
+        Dim cfg As Config = SearchTests.NewConfig(SearchTests.Button("one.exe", "<hint required=""true"">Tools &amp; more</hint>"))
         cfg(0)(0).Path = "C:\Tools"
         cfg(0)(0).SearchedFor = True
         cfg.Save()
@@ -29,6 +40,7 @@ Public Class ConfigTests
         Assert.Equal("C:\Tools", reread(0)(0).Path)
         Assert.True(reread(0)(0).SearchedFor)
         Assert.True(reread(0)(0).HintRequired)
+        Assert.Equal("Tools &amp; more", reread(0)(0).Hint)
     End Sub
 
     <Fact>
@@ -42,5 +54,11 @@ Public Class ConfigTests
         cfg.ClearSearchStatus()
         Assert.True(cfg.NeedToSearch)
         Assert.False(File.Exists(Path.GetDirectoryName(cfg.ConfigFilePath.Replace("\", "/")) & "/searchStatus.xml"))
+
+        ' A status file saved with no search time yet still takes one on the next run.
+        cfg.Status.SaveStatus(False)
+        Dim nextRun As New Config(cfg.ConfigFilePath)
+        nextRun.SaveSearchStatus()
+        Assert.False(New Config(cfg.ConfigFilePath).NeedToSearch)
     End Sub
 End Class

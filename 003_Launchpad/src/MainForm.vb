@@ -101,7 +101,11 @@ Public Class MainForm
             button.SearchedFor = True
             If app.PotentialPaths.Count > 0 Then button.Path = CStr(app.PotentialPaths(0))
         Next
-        Configuration.Save()
+        Try
+            Configuration.Save()
+        Catch ex As Exception
+            MessageBox.Show("The search results could not be saved: " & ex.Message, Text)
+        End Try
         Oem.Save()
         ShowButtons()
     End Sub
