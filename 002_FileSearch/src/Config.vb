@@ -728,9 +728,7 @@ Public Class Config
 		Try
 			Dim nodeList As XmlNodeList = n.GetElementsByTagName(element)
 
-			If node IsNot Nothing Then
-				node = nodeList.Item(0)
-			End If
+			node = nodeList.Item(0)
 
 			If nodeList.Item(0) Is Nothing Then
 				rs = defaultvalue
@@ -751,7 +749,9 @@ Public Class Config
 		Try
 			Dim nodeList As XmlNodeList = n.GetElementsByTagName(element)
 
-			node = nodeList.Item(0)
+			If node IsNot Nothing Then
+				node = nodeList.Item(0)
+			End If
 
 			If nodeList.Item(0) Is Nothing Then
 				rs = defaultvalue
@@ -780,7 +780,7 @@ Public Class Config
 			Next
 
 			Dim caption As String = GetConfigString(n, "caption", Nothing)
-			Dim hint As String = GetConfigXMLString(n, "hint", node, "")
+			Dim hint As String = GetConfigString(n, "hint", node, "")
 			Dim tooltip As String = GetConfigString(n, "tooltip", Nothing)
 			Dim appl As String = GetConfigString(n, "application", Nothing)
 			Dim path As String = GetConfigString(n, "path", Nothing)
@@ -1003,7 +1003,7 @@ Public Class Config
 					_hint.Attributes.Append(_att)
 				End If
 				_application.InnerText = Me(i)(n).Application
-				_hint.InnerXml = Me(i)(n).Hint
+				_hint.InnerText = Me(i)(n).Hint
 
 				_path.InnerText = Me(i)(n).Path
 				_excludeFromPath.InnerText = Me(i)(n).ExcludeFromPath

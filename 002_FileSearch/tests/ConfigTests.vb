@@ -40,7 +40,7 @@ Public Class ConfigTests
         Assert.Equal("C:\Tools", reread(0)(0).Path)
         Assert.True(reread(0)(0).SearchedFor)
         Assert.True(reread(0)(0).HintRequired)
-        Assert.Equal("Tools &amp; more", reread(0)(0).Hint)
+        Assert.Equal("Tools & more", reread(0)(0).Hint)
     End Sub
 
     <Fact>

@@ -72,14 +72,16 @@ Public Class SearchTests
             Button("hinted.exe", "<hint>Tools</hint>"),
             Button("loose.exe", "<hint>Nowhere</hint>"),
             Button("strict.exe", "<hint required=""true"">Nowhere</hint>"),
+            Button("amp.exe", "<hint required=""true"">R&amp;D</hint>"),
             Button("skip.exe", "<pathExclude>Old</pathExclude>"),
             Button("hidden.exe"))
-        Search(cfg, NewDrive("A/hinted.exe", "Tools/hinted.exe", "A/loose.exe", "A/strict.exe",
+        Search(cfg, NewDrive("A/hinted.exe", "Tools/hinted.exe", "A/loose.exe", "A/strict.exe", "R&D/amp.exe",
                              "Old/skip.exe", "New/skip.exe", "System Volume Information/x/hidden.exe"))
 
         Assert.Equal({"Tools"}, FoldersOf("hinted.exe"))
         Assert.Equal({"A"}, FoldersOf("loose.exe"))
         Assert.Empty(FoldersOf("strict.exe"))
+        Assert.Equal({"R&D"}, FoldersOf("amp.exe"))
         Assert.Equal({"New"}, FoldersOf("skip.exe"))
         Assert.Empty(FoldersOf("hidden.exe"))
     End Sub
