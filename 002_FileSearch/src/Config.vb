@@ -315,8 +315,8 @@ Public Class Config
 		ConfigFilePath = cfgFile
 		Try
 			Status = New StatusData(cfgFile)
-		Catch oOrException As Exception
-			Diagnostics.Trace.Write(oOrException)
+		Catch ex As Exception
+			Diagnostics.Trace.Write(ex)
 
 		End Try
 	End Sub
@@ -735,8 +735,8 @@ Public Class Config
 			Else
 				rs = nodeList.Item(0).InnerText
 			End If
-		Catch oOrException As Exception
-			Diagnostics.Trace.Write(oOrException)
+		Catch ex As Exception
+			Diagnostics.Trace.Write(ex)
 			Return defaultvalue
 		End Try
 
@@ -758,8 +758,8 @@ Public Class Config
 			Else
 				rs = nodeList.Item(0).InnerXml
 			End If
-		Catch oOrException As Exception
-			Diagnostics.Trace.Write(oOrException)
+		Catch ex As Exception
+			Diagnostics.Trace.Write(ex)
 			Return defaultvalue
 		End Try
 
@@ -797,8 +797,8 @@ Public Class Config
 					ab.HintRequired = True
 				End If
 			End If
-		Catch oOrException As Exception
-			Diagnostics.Trace.Write(oOrException)
+		Catch ex As Exception
+			Diagnostics.Trace.Write(ex)
 		End Try
 
 		Return ab
@@ -828,9 +828,9 @@ Public Class Config
 			For Each o In ullist2
 				sourceAddressList.Add(o.InnerText)
 			Next
-		Catch oOrException As Exception
+		Catch ex As Exception
 
-			Diagnostics.Trace.Write(oOrException)
+			Diagnostics.Trace.Write(ex)
 		End Try
 
 		Dim caption As String = GetConfigString(n, "caption", Nothing)
@@ -878,8 +878,8 @@ Public Class Config
 			imageStream = myAssembly.GetManifestResourceStream("Service_Portal_Resources." + resourceName)
 			found = Image.FromStream(imageStream)
 			Return found
-		Catch oOrException As Exception
-			Diagnostics.Trace.Write(oOrException)
+		Catch ex As Exception
+			Diagnostics.Trace.Write(ex)
 		End Try
 		Return Nothing
 
@@ -900,8 +900,8 @@ Public Class Config
 			imageStream = myAssembly.GetManifestResourceStream("Service_Portal_Resources." + resourceName)
 			found = New Icon(imageStream)
 			Return found
-		Catch oOrException As Exception
-			Diagnostics.Trace.Write(oOrException)
+		Catch ex As Exception
+			Diagnostics.Trace.Write(ex)
 		End Try
 		Return Nothing
 
@@ -926,8 +926,8 @@ Public Class Config
 				Dim group As AppGroup = ReadGroup(DirectCast(o, XmlElement))
 				AppGroups.Add(group)
 			Next
-		Catch oOrException As Exception
-			Diagnostics.Trace.Write(oOrException)
+		Catch ex As Exception
+			Diagnostics.Trace.Write(ex)
 		End Try
 	End Sub
 
@@ -942,8 +942,8 @@ Public Class Config
 				ConfigDocument.DocumentElement.RemoveChild(ullist(i))
 				i -= 1
 			Loop
-		Catch oOrException As Exception
-			Diagnostics.Trace.Write(oOrException)
+		Catch ex As Exception
+			Diagnostics.Trace.Write(ex)
 		End Try
 	End Sub
 
@@ -1050,8 +1050,8 @@ Public Class Config
 	Public Sub SaveSearchStatus()
 		Try
 			Status.SaveStatus(True)
-		Catch oOrException As Exception
-			Diagnostics.Trace.Write(oOrException)
+		Catch ex As Exception
+			Diagnostics.Trace.Write(ex)
 
 		End Try
 	End Sub
@@ -1062,8 +1062,8 @@ Public Class Config
 	Public Sub ClearSearchStatus()
 		Try
 			Status.ClearSearchStatus()
-		Catch oOrException As Exception
-			Diagnostics.Trace.Write(oOrException)
+		Catch ex As Exception
+			Diagnostics.Trace.Write(ex)
 
 		End Try
 	End Sub
@@ -1080,15 +1080,15 @@ Public Class Config
 					Try
 						mAttributes = mAttributes And Not FileAttributes.ReadOnly
 						System.IO.File.SetAttributes(Me.ConfigFilePath, mAttributes)
-					Catch oOrException As Exception
+					Catch ex As Exception
 						Throw New Exception("The configuration file is read-only and could not be overwritten.")
 					End Try
 				End If
 				ConfigDocument.Save(Me.ConfigFilePath)
 			End If
 			Status.SaveStatus(True)
-		Catch oOrException As Exception
-			Diagnostics.Trace.Write(oOrException)
+		Catch ex As Exception
+			Diagnostics.Trace.Write(ex)
 			' The caller must know that the file was not written.
 			Throw
 		End Try

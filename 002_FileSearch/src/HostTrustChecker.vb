@@ -10,13 +10,13 @@ Friend NotInheritable Class HostTrustChecker
 		If requireFullTrust Then
 			Try
 				CheckHostArchitecture(throwOnError)
-			Catch generatedExceptionName As System.Security.SecurityException
+			Catch ex As System.Security.SecurityException
 				Dim msg As String = String.Format("The assembly '{0}' requires Full Trust to run properly. Please contact the publisher for instructions on how to enable Full Trust.", System.Reflection.Assembly.GetExecutingAssembly())
 				If Environment.UserInteractive Then
 					MessageBox.Show(Nothing, msg, "Full Trust Required", MessageBoxButtons.OK, MessageBoxIcon.Error)
 					Environment.[Exit](1)
 				End If
-				Throw New InvalidOperationException(msg, generatedExceptionName)
+				Throw New InvalidOperationException(msg, ex)
 			End Try
 		End If
 		CheckX86()
