@@ -32,32 +32,23 @@ Public Class AppButton
 		Me.LatestVersionText = latestVer
 
 		If Me.ApplicationName.ToLower().Equals("1k2k_fleets.exe") Then
-			Dim curVer As String = GetAppVersion(System.IO.Path.Combine(Me.PathText, Me.ApplicationName))
-			CurrentVersionText = curVer
+			CurrentVersionText = GetAppVersion(System.IO.Path.Combine(Me.PathText, Me.ApplicationName))
 		ElseIf Me.ApplicationName.ToLower().Equals("ecuapp.exe") Then
-			Dim curVer As String = GetAppVersion(System.IO.Path.Combine(Me.PathText, Me.ApplicationName))
-			CurrentVersionText = curVer
+			CurrentVersionText = GetAppVersion(System.IO.Path.Combine(Me.PathText, Me.ApplicationName))
 		ElseIf Me.ApplicationName.ToLower().Equals("serviceranger.exe") Then
-			Dim curVer As String = GetAppVersion(System.IO.Path.Combine(Me.PathText, Me.ApplicationName))
-			CurrentVersionText = curVer
+			CurrentVersionText = GetAppVersion(System.IO.Path.Combine(Me.PathText, Me.ApplicationName))
 		ElseIf Me.ApplicationName.ToLower().Equals("etech.exe") Then
-			Dim curVer As String = GetAppVersion(System.IO.Path.Combine(Me.PathText, Me.ApplicationName))
-			CurrentVersionText = curVer
+			CurrentVersionText = GetAppVersion(System.IO.Path.Combine(Me.PathText, Me.ApplicationName))
 		ElseIf Me.ApplicationName.ToLower().Equals("insite.exe") Then
-			Dim curVer As String = GetAppVersion(System.IO.Path.Combine(Me.PathText, Me.ApplicationName))
-			CurrentVersionText = curVer
+			CurrentVersionText = GetAppVersion(System.IO.Path.Combine(Me.PathText, Me.ApplicationName))
 		ElseIf Me.ApplicationName.ToLower().Equals("dddl.exe") Then
-			Dim curVer As String = GetAppVersion(System.IO.Path.Combine(Me.PathText, "dddl.ovl"))
-			CurrentVersionText = curVer
+			CurrentVersionText = GetAppVersion(System.IO.Path.Combine(Me.PathText, "dddl.ovl"))
 		ElseIf Me.ApplicationName.ToLower().Equals("launchdd.exe") Then
-			Dim curVer As String = GetAppVersion(System.IO.Path.Combine(Me.PathText, "drumroll.exe"))
-			CurrentVersionText = curVer
+			CurrentVersionText = GetAppVersion(System.IO.Path.Combine(Me.PathText, "drumroll.exe"))
 		ElseIf Me.ApplicationName.ToLower().Equals("dlb.jar") Then
-			Dim curVer As String = "Not Available"
-			CurrentVersionText = curVer
+			CurrentVersionText = "Not Available"
 		ElseIf Me.ApplicationName.ToLower().Equals("mwmain.exe") Then
-			Dim curVer As String = GetAppVersion(System.IO.Path.Combine(Me.PathText, Me.ApplicationName))
-			CurrentVersionText = curVer
+			CurrentVersionText = GetAppVersion(System.IO.Path.Combine(Me.PathText, Me.ApplicationName))
 		End If
 	End Sub
 
@@ -264,7 +255,7 @@ Public Class Config
 	Friend BackupDocument As New XmlDocument()
 	Friend ScratchDocument As New XmlDocument()
 	Friend VersionText As String
-	Friend VersionNumber As [Double]
+	Friend VersionNumber As Double
 	Friend AppGroups As New ArrayList()
 	Friend AppIconResource As Icon
 	Friend CaptionText As String
@@ -332,7 +323,7 @@ Public Class Config
 	''' <summary>
 	''' Gets the version number contained in the configuration file.
 	''' </summary>
-	Public ReadOnly Property VersionNo() As [Double]
+	Public ReadOnly Property VersionNo() As Double
 		Get
 			Return Me.VersionNumber
 		End Get
@@ -786,11 +777,9 @@ Public Class Config
 			Dim path As String = GetConfigString(n, "path", Nothing)
 			Dim pathexclude As String = GetConfigString(n, "pathExclude", Nothing)
 			Dim arguments As String = GetConfigString(n, "arguments", Nothing)
-			Dim manu As ArrayList = myManufacturer
-			Dim m_searchedFor As Boolean = searchedFor
 			Dim currentVer As String = GetConfigString(n, "currentVer", Nothing)
 			Dim latestVer As String = GetConfigString(n, "latestVer", Nothing)
-			ab = New AppButton(caption, hint, tooltip, appl, path, pathexclude, arguments, manu, m_searchedFor, _
+			ab = New AppButton(caption, hint, tooltip, appl, path, pathexclude, arguments, myManufacturer, searchedFor, _
 				currentVer, latestVer)
 			If node.Attributes.Count > 0 Then
 				If node.Attributes.GetNamedItem("required").InnerText.ToLower() = "true" Then
@@ -873,11 +862,9 @@ Public Class Config
 		Try
 			Dim myAssembly As System.Reflection.Assembly
 			Dim imageStream As Stream
-			Dim found As Image
 			myAssembly = System.Reflection.Assembly.Load("Service Portal Resources")
 			imageStream = myAssembly.GetManifestResourceStream("Service_Portal_Resources." + resourceName)
-			found = Image.FromStream(imageStream)
-			Return found
+			Return Image.FromStream(imageStream)
 		Catch ex As Exception
 			Diagnostics.Trace.Write(ex)
 		End Try
@@ -895,11 +882,9 @@ Public Class Config
 		Try
 			Dim myAssembly As System.Reflection.Assembly
 			Dim imageStream As Stream
-			Dim found As Icon
 			myAssembly = System.Reflection.Assembly.Load("Service Portal Resources")
 			imageStream = myAssembly.GetManifestResourceStream("Service_Portal_Resources." + resourceName)
-			found = New Icon(imageStream)
-			Return found
+			Return New Icon(imageStream)
 		Catch ex As Exception
 			Diagnostics.Trace.Write(ex)
 		End Try
