@@ -16,14 +16,14 @@ Public Class AppButton
 	Friend LatestVersionText As String
 
 	Public Sub New(caption As String, hint As String, tooltip As String, app As String, _
-			i_path As String, pathexclude As String, args As String, manu As ArrayList, _
+			path As String, pathexclude As String, args As String, manu As ArrayList, _
 			searchedFor As Boolean, currentVer As String, latestVer As String)
 		Me.CaptionText = caption
 		Me.HintText = hint
 		Me.HintRequiredFlag = False
 		Me.TooltipText = tooltip
 		Me.ApplicationName = app
-		Me.PathText = i_path
+		Me.PathText = path
 		Me.ExcludeFromPathText = pathexclude
 		Me.ArgumentsText = args
 		Me.ManufacturerList = manu
@@ -760,13 +760,13 @@ Public Class Config
 	Private Function ReadAppButton(ByRef n As System.Xml.XmlElement) As AppButton
 
 		Dim ab As AppButton = Nothing
-		Dim ullist As XmlNodeList
+		Dim manufacturerNodes As XmlNodeList
 		Dim node As XmlNode = Nothing
 		Dim myManufacturer As New ArrayList()
 		Try
 			Dim searchedFor As Boolean = Convert.ToBoolean(GetConfigString(n, "searchedFor", Nothing, "False"))
-			ullist = n.GetElementsByTagName("manufacturer")
-			For Each node In ullist
+			manufacturerNodes = n.GetElementsByTagName("manufacturer")
+			For Each node In manufacturerNodes
 				myManufacturer.Add(node.InnerText)
 			Next
 
@@ -796,25 +796,25 @@ Public Class Config
 
 	Private Function ReadGroup(ByRef n As System.Xml.XmlElement) As AppGroup
 		Dim o As XmlNode
-		Dim localebuttons As New ArrayList()
-		Dim ullist As XmlNodeList
+		Dim buttons As New ArrayList()
+		Dim appButtonNodes As XmlNodeList
 		Dim mIDList As New ArrayList()
-		Dim ullist1 As XmlNodeList
+		Dim mIDNodes As XmlNodeList
 		Dim sourceAddressList As New ArrayList()
-		Dim ullist2 As XmlNodeList
+		Dim sourceAddressNodes As XmlNodeList
 
 		Try
-			ullist = n.GetElementsByTagName("appButton")
-			ullist1 = n.GetElementsByTagName("mID")
-			ullist2 = n.GetElementsByTagName("sourceAddress")
-			For Each o In ullist
-				localebuttons.Add(ReadAppButton(DirectCast(o, XmlElement)))
+			appButtonNodes = n.GetElementsByTagName("appButton")
+			mIDNodes = n.GetElementsByTagName("mID")
+			sourceAddressNodes = n.GetElementsByTagName("sourceAddress")
+			For Each o In appButtonNodes
+				buttons.Add(ReadAppButton(DirectCast(o, XmlElement)))
 
 			Next
-			For Each o In ullist1
+			For Each o In mIDNodes
 				mIDList.Add(o.InnerText)
 			Next
-			For Each o In ullist2
+			For Each o In sourceAddressNodes
 				sourceAddressList.Add(o.InnerText)
 			Next
 		Catch ex As Exception
@@ -824,27 +824,27 @@ Public Class Config
 
 		Dim caption As String = GetConfigString(n, "caption", Nothing)
 		Dim tooltip As String = GetConfigString(n, "tooltip", Nothing)
-		Return New AppGroup(caption, tooltip, sourceAddressList, mIDList, localebuttons)
+		Return New AppGroup(caption, tooltip, sourceAddressList, mIDList, buttons)
 	End Function
 
-	Public Function GetConfigString(ByRef m_reader As XmlDocument, ByVal defaultvalue As String, ByVal attribute As String) As String
-		Return GetConfigString(m_reader.DocumentElement, attribute, Nothing, defaultvalue)
+	Public Function GetConfigString(ByRef document As XmlDocument, ByVal defaultvalue As String, ByVal element As String) As String
+		Return GetConfigString(document.DocumentElement, element, Nothing, defaultvalue)
 	End Function
 
-	Public Function GetConfigInteger(ByRef m_reader As XmlDocument, ByVal defaultvalue As String, ByVal attribute As String) As Integer
-		Return Convert.ToInt32(GetConfigString(m_reader, defaultvalue, attribute))
+	Public Function GetConfigInteger(ByRef document As XmlDocument, ByVal defaultvalue As String, ByVal element As String) As Integer
+		Return Convert.ToInt32(GetConfigString(document, defaultvalue, element))
 	End Function
 
-	Public Function GetConfigBoolean(ByRef m_reader As XmlDocument, ByVal defaultvalue As String, ByVal attribute As String) As Boolean
-		Return Convert.ToBoolean(GetConfigString(m_reader, defaultvalue, attribute))
+	Public Function GetConfigBoolean(ByRef document As XmlDocument, ByVal defaultvalue As String, ByVal element As String) As Boolean
+		Return Convert.ToBoolean(GetConfigString(document, defaultvalue, element))
 	End Function
 
-	Public Function GetConfigHex(ByRef m_reader As XmlDocument, ByVal defaultvalue As String, ByVal attribute As String) As Integer
-		Return Convert.ToInt32(GetConfigString(m_reader, defaultvalue, attribute), 16)
+	Public Function GetConfigHex(ByRef document As XmlDocument, ByVal defaultvalue As String, ByVal element As String) As Integer
+		Return Convert.ToInt32(GetConfigString(document, defaultvalue, element), 16)
 	End Function
 
-	Private Function GetConfigColor(ByRef m_reader As XmlDocument, ByVal defaultvalue As String, ByVal attribute As String) As Color
-		Dim temp As Integer = GetConfigHex(m_reader, defaultvalue, attribute)
+	Private Function GetConfigColor(ByRef document As XmlDocument, ByVal defaultvalue As String, ByVal element As String) As Color
+		Dim temp As Integer = GetConfigHex(document, defaultvalue, element)
 		Dim b As Integer = temp Mod 256
 		temp >>= 8
 		Dim g As Integer = temp Mod 256
@@ -898,7 +898,7 @@ Public Class Config
 	Public Sub ReadApps()
 		Dim o As XmlNode
 
-		Dim ullist As XmlNodeList
+		Dim appGroupNodes As XmlNodeList
 		Try
 			ConfigDocument = New XmlDocument()
 			ConfigDocument.Load(ConfigFilePath)
@@ -906,8 +906,8 @@ Public Class Config
 			VersionNumber = Val(VersionText)
 			VersionText = VersionText.Insert(3, "-")
 			'Get the appGroups
-			ullist = ConfigDocument.DocumentElement.GetElementsByTagName("appGroup")
-			For Each o In ullist
+			appGroupNodes = ConfigDocument.DocumentElement.GetElementsByTagName("appGroup")
+			For Each o In appGroupNodes
 				Dim group As AppGroup = ReadGroup(DirectCast(o, XmlElement))
 				AppGroups.Add(group)
 			Next
@@ -918,13 +918,13 @@ Public Class Config
 
 	' Remove the AppGroups from the document
 	Private Sub ClearGroups()
-		Dim ullist As XmlNodeList
+		Dim appGroupNodes As XmlNodeList
 
 		Try
-			ullist = ConfigDocument.DocumentElement.GetElementsByTagName("appGroup")
-			Dim i As Integer = ullist.Count - 1
+			appGroupNodes = ConfigDocument.DocumentElement.GetElementsByTagName("appGroup")
+			Dim i As Integer = appGroupNodes.Count - 1
 			Do While i >= 0
-				ConfigDocument.DocumentElement.RemoveChild(ullist(i))
+				ConfigDocument.DocumentElement.RemoveChild(appGroupNodes(i))
 				i -= 1
 			Loop
 		Catch ex As Exception
