@@ -16,7 +16,7 @@ Public Class FileFinder
     End Function
 
     Friend Const WindowsFolderId As Integer = 36
-    Friend Const ShellFolderId As Integer = 10
+    Friend Const RecycleBinFolderId As Integer = 10
     Friend Configuration As Config
     Friend StopRequested As Boolean
     Friend CurrentLocation As String
@@ -53,7 +53,6 @@ Public Class FileFinder
     Private Sub Search()
         Dim pathDir As String
         Dim searchQueue As New Queue
-        Dim iter As Integer = 0
         Dim pointerToDir As String
         Dim apps As ArrayList
         Dim exemptDirectories As New ArrayList
@@ -61,7 +60,7 @@ Public Class FileFinder
         Try
 
             exemptDirectories = GetExemptionList()
-            Dim pathFound As Boolean
+            Dim allSearchedFor As Boolean
             Dim searchDrive As System.Management.ManagementObject
             Dim driveClass As New ManagementClass("Win32_LogicalDisk")
             For Each searchDrive In driveClass.GetInstances()
@@ -83,7 +82,7 @@ Public Class FileFinder
             apps = New ArrayList
             ' Adds one PathlessApp per configured application lacking a valid path. Calling it
             ' also clears Path on those configuration entries.
-            GetConfigData(apps, pathFound)
+            GetConfigData(apps, allSearchedFor)
 
             Trace.WriteLine("Starting search at: " + Now.ToString)
             'search starting at root of each local hard drive
@@ -258,13 +257,13 @@ Public Class FileFinder
         Dim err As String
         Try
             If Not StopRequested Then StopSearching()
-            Dim isCSV As Boolean = False
-            err = GetConfigData(Nothing, isCSV)
+            Dim allSearchedFor As Boolean = False
+            err = GetConfigData(Nothing, allSearchedFor)
             ' The message is empty only when every application exists at its recorded path, and
             ' then no search starts.
             If Not err.Equals(String.Empty) Then
                 'search here
-                If Not isCSV Then
+                If Not allSearchedFor Then
                     DoSearch()
                     RaiseEvent SearchUpdate(CurrentLocation)
                 Else
@@ -298,7 +297,7 @@ Public Class FileFinder
     End Sub
     Public Sub StopSearching()
         Try
-            Dim tip As Boolean = False
+            Dim timedOut As Boolean = False
             Dim count As Integer = 0
             Trace.WriteLine("Stopping search thread")
             StopRequested = True     'stop the search thread
@@ -309,12 +308,12 @@ Public Class FileFinder
                     Thread.Sleep(10)
                     count += 1
                     If count > 100 Then
-                        tip = True
+                        timedOut = True
                         Exit While
                     End If
                 End While
             End If
-            If tip Then
+            If timedOut Then
                 SearchThread.Abort()
                 Trace.WriteLine("Thread Aborted in Stop()")
             End If
@@ -339,13 +338,13 @@ Public Class FileFinder
             exemptDirectories.AddRange(GetNormalizedPathList(System.Environment.SystemDirectory))
             exemptDirectories.AddRange(GetNormalizedPathList(System.IO.Path.GetTempPath))
             ' SHGetFolderPath needs a buffer of at least MAX_PATH (260) characters.
-            Dim sell As New System.Text.StringBuilder(300)
+            Dim folderPath As New System.Text.StringBuilder(300)
             ' A zero return means success; on failure that folder simply is not exempted.
-            If SHGetFolderPath(IntPtr.Zero, WindowsFolderId, IntPtr.Zero, 0, sell) = 0 Then
-                exemptDirectories.AddRange(GetNormalizedPathList(sell.ToString))
+            If SHGetFolderPath(IntPtr.Zero, WindowsFolderId, IntPtr.Zero, 0, folderPath) = 0 Then
+                exemptDirectories.AddRange(GetNormalizedPathList(folderPath.ToString))
             End If
-            If SHGetFolderPath(IntPtr.Zero, ShellFolderId, IntPtr.Zero, 0, sell) = 0 Then
-                exemptDirectories.AddRange(GetNormalizedPathList(sell.ToString))
+            If SHGetFolderPath(IntPtr.Zero, RecycleBinFolderId, IntPtr.Zero, 0, folderPath) = 0 Then
+                exemptDirectories.AddRange(GetNormalizedPathList(folderPath.ToString))
             End If
             exemptDirectories.Add("\Temp")
 
@@ -397,10 +396,10 @@ Public Class FileFinder
     ''' Returns one line per application lacking a valid path, or an empty string when all are
     ''' found.
     ''' </summary>
-    Private Function GetConfigData(ByRef Apps As ArrayList, ByRef isCSV As Boolean) As String
+    Private Function GetConfigData(ByRef Apps As ArrayList, ByRef allSearchedFor As Boolean) As String
         Dim tempStr As String = ""
         Try
-            isCSV = True
+            allSearchedFor = True
             For g As Integer = 0 To Configuration.Count - 1
                 For a As Integer = 0 To Configuration(g).Count - 1
                     Dim App As String = Configuration(g)(a).Application
@@ -414,7 +413,7 @@ Public Class FileFinder
                         ' its flag.
                         If Not App_ReportedPath = "" Then Configuration(g)(a).SearchedFor = False
                         If Not Configuration(g)(a).SearchedFor Then
-                            isCSV = False
+                            allSearchedFor = False
                         End If
 
                         If App_ReportedPath Is Nothing Then App_ReportedPath = ""
