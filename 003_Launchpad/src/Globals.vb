@@ -17,12 +17,9 @@ Public Module Globals
     ''' this function to be relative to years.</remarks>
     Public Function CalculateJulianDate(ByVal vDate As System.DateTime) As Integer
         ' calculate julian date
-        Dim nJD As Integer = 0
         ' Counts day boundaries from 05/24/1968 to vDate, so earlier dates give negative values.
-        ' The "000" format only pads the text before CLng parses it back, so the number is
-        ' unchanged. Ex: 1/1/2000 gives 11544.
-        nJD = CLng(Format(DateDiff(DateInterval.Day, #5/24/1968#, vDate), "000"))
-        Return nJD
+        ' Ex: 1/1/2000 gives 11544.
+        Return DateDiff(DateInterval.Day, #5/24/1968#, vDate)
     End Function
 
 #Region "Windows Activation"
@@ -55,7 +52,7 @@ Public Module Globals
                     ' Only the first process returned for the name is activated.
                     Dim dwProcess As Process = arrProcess(0)
                     Dim hApp As IntPtr = dwProcess.MainWindowHandle
-                    Dim hPrevious As IntPtr = SetActiveWindow(hApp)
+                    SetActiveWindow(hApp)
                     SwitchToThisWindow(hApp, True)
                 End If
                 ctr += 1
