@@ -12,7 +12,7 @@ Public Class XmlEncryption
 
     Try
       ' Must match the settings in EncryptXML, or existing .enc files won't decrypt.
-      Dim enc As New Encryption.Symmetric(UniquenessConstraintTable.Default, Encryption.Symmetric.Provider.Rijndael, True)
+      Dim enc As New Encryption.Symmetric(OEMDataKey.Default, Encryption.Symmetric.Provider.Rijndael, True)
       If File.Exists(fileName + ".enc") Then
         Dim fs As New FileStream(fileName + ".enc", FileMode.Open, FileAccess.Read)
         ' VB array bounds are inclusive, so Length - 1 gives Length bytes.
@@ -38,7 +38,7 @@ Public Class XmlEncryption
 
   Public Shared Sub EncryptXML(ByVal fileName As String, ByVal xmlData As String)
     Try
-      Dim enc As New Encryption.Symmetric(UniquenessConstraintTable.Default, Encryption.Symmetric.Provider.Rijndael, True)
+      Dim enc As New Encryption.Symmetric(OEMDataKey.Default, Encryption.Symmetric.Provider.Rijndael, True)
 
       ' Keeps the written name equal to the one DecryptXml checks first.
       If fileName.EndsWith(".enc") = False Then
