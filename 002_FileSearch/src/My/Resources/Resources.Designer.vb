@@ -11,7 +11,7 @@ Namespace My.Resources
     <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Resources.Tools.StronglyTypedResourceBuilder", "2.0.0.0"),  _
      Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
      Global.Microsoft.VisualBasic.HideModuleNameAttribute()>  _
-    Friend Module ResourceProvider
+    Friend Module Resources
         
         Private CachedResourceManager As Global.System.Resources.ResourceManager
         
@@ -24,7 +24,7 @@ Namespace My.Resources
         Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
             Get
                 If Object.ReferenceEquals(CachedResourceManager, Nothing) Then
-                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("FileSearch.Resources", GetType(ResourceProvider).Assembly)
+                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("FileSearch.Resources", GetType(Resources).Assembly)
                     CachedResourceManager = temp
                 End If
                 Return CachedResourceManager
