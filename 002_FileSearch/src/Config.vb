@@ -734,29 +734,6 @@ Public Class Config
 		Return rs
 	End Function
 
-	Private Function GetConfigXMLString(n As System.Xml.XmlElement, ByVal element As String, ByRef node As XmlNode, Optional ByVal defaultvalue As String = "") As String
-		Dim rs As String
-
-		Try
-			Dim nodeList As XmlNodeList = n.GetElementsByTagName(element)
-
-			If node IsNot Nothing Then
-				node = nodeList.Item(0)
-			End If
-
-			If nodeList.Item(0) Is Nothing Then
-				rs = defaultvalue
-			Else
-				rs = nodeList.Item(0).InnerXml
-			End If
-		Catch ex As Exception
-			Diagnostics.Trace.Write(ex)
-			Return defaultvalue
-		End Try
-
-		Return rs
-	End Function
-
 	Private Function ReadAppButton(ByRef n As System.Xml.XmlElement) As AppButton
 
 		Dim ab As AppButton = Nothing
